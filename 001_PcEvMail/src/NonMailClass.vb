@@ -449,7 +449,7 @@ Public Class NonMailClass
     End Function
 
     Private Function SMTP_SendFile( _
-        ByVal stm, _
+        ByVal stm As Object, _
         ByVal bod As String, _
         ByVal pth As String) As Byte()
 
@@ -545,7 +545,7 @@ Public Class NonMailClass
     End Function
 
     Private Function SMTP_WriteAndRead( _
-        ByVal stm, _
+        ByVal stm As Object, _
         ByVal req As String, _
         ByVal res As Boolean) As String
 
@@ -749,7 +749,7 @@ Public Class NonMailClass
     End Function
 
     Private Function POP_WriteAndRead( _
-        ByVal stm, _
+        ByVal stm As Object, _
         ByVal req As String) As String
 
         Dim vsnd As String, vhed() As Byte _
