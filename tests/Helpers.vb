@@ -59,7 +59,7 @@ Friend Class ScriptedPeer
             If b < 0 Then Return False
             rcv.WriteByte(CByte(b))
             If ending IsNot Nothing AndAlso rcv.Length - start >= ending.Length AndAlso
-               Text.Encoding.ASCII.GetString(rcv.ToArray(), CInt(rcv.Length) - ending.Length, ending.Length) = ending Then Return True
+               Text.Encoding.ASCII.GetString(rcv.GetBuffer(), CInt(rcv.Length) - ending.Length, ending.Length) = ending Then Return True
         Loop
     End Function
 End Class
