@@ -63,10 +63,9 @@ Public Class FrmMainTests
         Box("txtUpdFilePath").Text = watched
         Ctl(Of CheckBox)(frm, "chkUpdFileMail").Checked = True
         Ctl(Of ComboBox)(frm, "cmbMailAuth").Text = "SMTP AUTH PLAIN"
-        Dim texts = ClickSet(DialogResult.Yes, DialogResult.OK)
-        ' The service step needs the Windows service manager and ends in the error path here
-        Assert.Equal("設定しますが宜しいですか？　", texts(0))
-        Assert.StartsWith("＜システムエラー＞" & vbCrLf & "PcEvMailEnv.frmMain.btnSet_Click", texts(1))
+        Ctl(Of Button)(frm, "btnStart").PerformClick()
+        Assert.Equal({"設定しますが宜しいですか？　", "設定しました。　"}, ClickSet(DialogResult.Yes, DialogResult.OK))
+        Assert.Equal("Running", File.ReadAllText(ServiceFile))
         Dim env = Saved()
         Assert.Equal({"30", "60", "guest,,admin", "True", watched, "20240102030405", "SMTP AUTH PLAIN", "587", "other@example.com"},
                      {env.StartWaitTime.ToString(), env.PcEvCheckTime.ToString(), String.Join(",", env.ExemptUser),
@@ -128,11 +127,15 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub ServiceState_WithoutTheServiceManager_IsLoggedAndBothButtonsOff()
-        Dim log = Path.Combine(Dir, "Log", Now.ToString("yyyyMMdd") & ".log")
-        File.Delete(log)
+    Public Sub Service_StartAndStopSwitchTheButtonsAtTheNextTick()
         frm = OpenForm(Good())
-        Assert.False(Ctl(Of Button)(frm, "btnStart").Enabled Or Ctl(Of Button)(frm, "btnStop").Enabled)
-        Assert.Contains("PcEvMailEnv.frmMain.Timer1_Tick" & vbCrLf & "System.NotImplementedException", File.ReadAllText(log))
+        Dim start = Ctl(Of Button)(frm, "btnStart"), [stop] = Ctl(Of Button)(frm, "btnStop")
+        Assert.True(start.Enabled And Not [stop].Enabled)
+        start.PerformClick()
+        Assert.Equal("Running", NextTick(Function() [stop].Enabled))
+        Assert.False(start.Enabled)
+        [stop].PerformClick()
+        Assert.Equal("Stopped", NextTick(Function() start.Enabled))
+        Assert.False([stop].Enabled)
     End Sub
 End Class

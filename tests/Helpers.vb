@@ -96,10 +96,12 @@ End Class
 Friend Module FormHelpers
     Public ReadOnly Dir As String = AppDomain.CurrentDomain.BaseDirectory
     Public ReadOnly EnvFile As String = Path.Combine(Dir, "PcEvMail.xml")
+    Public ReadOnly ServiceFile As String = Path.Combine(Dir, "PcEvMail.service")
 
-    ''' <summary>Writes the settings file (none when env is Nothing) and opens the window as the program does.</summary>
+    ''' <summary>Writes the settings file (none when env is Nothing), stops the service and opens the window as the program does.</summary>
     Public Function OpenForm(env As PcEvMailEnv.clsEnv.EnvFields) As PcEvMailEnv.frmMain
         File.Delete(EnvFile)
+        File.Delete(ServiceFile)
         If env IsNot Nothing Then
             PcEvMailEnv.clsEnv.Fields = env
             PcEvMailEnv.clsEnv.serialize()
@@ -107,6 +109,16 @@ Friend Module FormHelpers
         Dim frm As New PcEvMailEnv.frmMain
         frm.Show()
         Return frm
+    End Function
+
+    ''' <summary>Runs the window's events until done holds (3 s at most), then returns the service's state file.</summary>
+    Public Function NextTick(done As Func(Of Boolean)) As String
+        Dim limit = Now.AddSeconds(3)
+        Do Until done() OrElse Now > limit
+            Application.DoEvents()
+            Thread.Sleep(20)
+        Loop
+        Return File.ReadAllText(ServiceFile)
     End Function
 
     Public Function Ctl(Of T As Control)(frm As Form, name As String) As T
