@@ -10,7 +10,7 @@ Imports System.Threading
 ''' <summary>
 ''' A mail server on 127.0.0.1 that plays a fixed script: it sends the first reply on connect and
 ''' each next one after a command line (after a 354 reply, after the message's CRLF.CRLF), and
-''' keeps every byte the client sent.
+''' keeps every byte the client sent. Replies go out in UTF-8.
 ''' </summary>
 Friend Class ScriptedPeer
     Private ReadOnly lsn As New TcpListener(IPAddress.Loopback, 0)
@@ -42,7 +42,7 @@ Friend Class ScriptedPeer
             Dim ending = vbCrLf
             For i = 0 To replies.Length - 1
                 If i > 0 AndAlso Not ReadUntil(stm, ending) Then Exit For
-                Dim out = Text.Encoding.ASCII.GetBytes(replies(i))
+                Dim out = Text.Encoding.UTF8.GetBytes(replies(i))
                 stm.Write(out, 0, out.Length)
                 ending = If(replies(i).StartsWith("354"), vbCrLf & "." & vbCrLf, vbCrLf)
             Next

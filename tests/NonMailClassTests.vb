@@ -23,14 +23,15 @@ Public Class NonMailClassTests
         Dim peer As New ScriptedPeer(Greeting, Ehlo, "334 VXNlcm5hbWU6" & vbCrLf, "334 UGFzc3dvcmQ6" & vbCrLf,
                                      "235 ok" & vbCrLf, Ok, Ok, Ok, Data, Ok, Bye)
         Assert.Equal("", mail.SmtpSend("127.0.0.1", peer.Port, "tim", "tanstaaftanstaaf", "tim@example.com",
-                                       "a@x.example; b@y.example", "件名", "line" & vbCrLf & "." & vbCrLf & "end", ""))
+                                       "a@x.example; b@y.example", "件名", "line" & vbCrLf & "." & vbCrLf & ".x" & vbCrLf & "end", ""))
         Dim sent = peer.Received
         Assert.Contains(vbCrLf & "AUTH LOGIN" & vbCrLf & "dGlt" & vbCrLf & "dGFuc3RhYWZ0YW5zdGFhZg==" & vbCrLf &
                         "MAIL FROM:<tim@example.com>" & vbCrLf &
                         "RCPT TO:<a@x.example>" & vbCrLf & "RCPT TO:<b@y.example>" & vbCrLf & "DATA" & vbCrLf, sent)
         Assert.Contains(vbCrLf & "To: <a@x.example>," & vbCrLf & vbTab & "<b@y.example>" & vbCrLf, sent)
         Assert.Contains(vbCrLf & "Subject: =?ISO-2022-JP?B?GyRCN29MPhsoQg==?=" & vbCrLf, sent)
-        Assert.Contains(vbCrLf & "line" & vbCrLf & ".." & vbCrLf & "end" & vbCrLf & vbCrLf & "." & vbCrLf & "QUIT" & vbCrLf, sent)
+        ' every line that starts with a dot gets a second one
+        Assert.Contains(vbCrLf & "line" & vbCrLf & ".." & vbCrLf & "..x" & vbCrLf & "end" & vbCrLf & vbCrLf & "." & vbCrLf & "QUIT" & vbCrLf, sent)
     End Sub
 
     <Fact>
@@ -71,14 +72,16 @@ Public Class NonMailClassTests
         Assert.StartsWith("Content-Type: text/plain; charset=""ISO-2022-JP""" & vbCrLf, part(1))
         Assert.Contains("name=""=?ISO-2022-JP?B?GyRCRTpJVRsoQi5iaW4=?=""", part(2))
         Dim lines = part(2).Substring(part(2).IndexOf(vbCrLf & vbCrLf) + 4).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
-        Dim b64 = lines.TakeWhile(Function(l) l <> ".").ToArray()
+        Dim b64 = lines.TakeWhile(Function(l) l <> "--" & bdr & "--").ToArray()
         Assert.Equal({72, 72, 72, 52}, b64.Select(Function(l) l.Length))
         Assert.Equal(bytes, Convert.FromBase64String(String.Concat(b64)))
     End Sub
 
     <Fact>
     Public Sub PopRecv_UserPass_ReturnsTheReplyToTheCommand()
-        Dim retr = "+OK 40 octets" & vbCrLf & "Subject: s" & vbCrLf & vbCrLf & "body" & vbCrLf & "." & vbCrLf
+        ' The text part's charset is found after the multipart Content-Type, and the message decoded with it
+        Dim retr = "+OK 40 octets" & vbCrLf & "Content-Type: multipart/mixed; boundary=b" & vbCrLf & vbCrLf & "--b" & vbCrLf &
+            "Content-Type: text/plain; charset=UTF-8" & vbCrLf & vbCrLf & "本文" & vbCrLf & "." & vbCrLf
         Dim peer As New ScriptedPeer("+OK ready" & vbCrLf, "+OK" & vbCrLf, "+OK" & vbCrLf, retr, "+OK bye" & vbCrLf)
         Assert.Equal({retr}, mail.PopRecv("127.0.0.1", peer.Port, "u", "p", "RETR 1"))
         Assert.Equal("USER u" & vbCrLf & "PASS p" & vbCrLf & "RETR 1" & vbCrLf & "QUIT" & vbCrLf, peer.Received)
@@ -101,24 +104,30 @@ Public Class NonMailClassTests
             "To: a@x.example," & vbCrLf & vbTab & "b@y.example" & vbCrLf &
             "Subject: =?ISO-2022-JP?B?GyRCN29MPhsoQg==?=" & vbCrLf &
             "Content-Type: multipart/mixed; boundary=""b1""" & vbCrLf & vbCrLf &
-            "--b1" & vbCrLf & "Content-Type: text/plain; charset=""ISO-2022-JP""" & vbCrLf & vbCrLf & "本文" & vbCrLf &
+            "--b1" & vbCrLf & "Content-Type: text/plain; charset=""ISO-2022-JP""" & vbCrLf & vbCrLf & "本文..." & vbCrLf &
             "--b1" & vbCrLf & "Content-Type: application/octet-stream;" & vbCrLf & vbTab & "name=""a.bin""" & vbCrLf &
-            "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & "AAEC/w==" & vbCrLf & vbCrLf & "--b1--" & vbCrLf & "." & vbCrLf
+            "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & "AAEC/w==" & vbCrLf & vbCrLf &
+            "--b1" & vbCrLf & "Content-Type: text/plain; name=""n.txt""" & vbCrLf & "Content-Transfer-Encoding: 7bit" & vbCrLf & vbCrLf &
+            "a" & vbCrLf & vbCrLf & "b" & vbCrLf & "--b1--" & vbCrLf & "." & vbCrLf
         Dim from = "", tos = "", subj = "", body = "", fils = "", pths = ""
         mail.PopData(msg, from, tos, subj, body, fils, pths)
-        Assert.Equal({"山田 <taro@example.com>", "a@x.example,b@y.example", "件名", "本文", "a.bin"},
+        Assert.Equal({"山田 <taro@example.com>", "a@x.example,b@y.example", "件名", "本文...", "a.bin" & vbCrLf & "n.txt"},
                      {from, tos, subj, body, fils})
-        Assert.Equal(New Byte() {0, 1, 2, 255}, File.ReadAllBytes(pths))
+        Dim saved = Split(pths, vbCrLf)
+        Assert.Equal(New Byte() {0, 1, 2, 255}, File.ReadAllBytes(saved(0)))
+        ' a 7bit attachment is saved as its text, blank line included
+        Assert.Equal("a" & vbCrLf & vbCrLf & "b", File.ReadAllText(saved(1)))
     End Sub
 
     <Fact>
     Public Sub PopData_SinglePart_DecodesBase64AndUndoesDotStuffing()
-        Dim head = "+OK" & vbCrLf & "Subject: s" & vbCrLf
+        Dim head = "+OK" & vbCrLf & "Subject: Re: s" & vbCrLf
         Dim from = "", tos = "", subj = "", body = "", fils = "", pths = ""
         mail.PopData(head & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf &
                      "44GT44KT44Gr44Gh44Gv" & vbCrLf & "." & vbCrLf, from, tos, subj, body, fils, pths)
-        Assert.Equal("こんにちは", body)
-        mail.PopData(head & vbCrLf & "a" & vbCrLf & ".." & vbCrLf & "b" & vbCrLf & "." & vbCrLf, from, tos, subj, body, fils, pths)
-        Assert.Equal("a" & vbCrLf & "." & vbCrLf & "b", body)
+        Assert.Equal({"Re: s", "こんにちは"}, {subj, body})
+        ' only a dot at the start of a line was doubled
+        mail.PopData(head & vbCrLf & "a" & vbCrLf & ".." & vbCrLf & "b... c" & vbCrLf & "." & vbCrLf, from, tos, subj, body, fils, pths)
+        Assert.Equal("a" & vbCrLf & "." & vbCrLf & "b... c", body)
     End Sub
 End Class

@@ -57,7 +57,7 @@ Public Class NonMailClass
         Try
             'コネクション送信待機
             Dim octk As Long = CONWSEC - (Now.Ticks - LASTTIC) _
-             / 10000 Mod 100000
+             / 10000
             ' Keeps at least CONWSEC ms between connections of this instance, SMTP or POP.
             ' Example: if the last one closed 2000 ms ago, this sleeps 3000 ms.
             If octk > 0 Then Threading.Thread.Sleep(octk)
@@ -244,13 +244,13 @@ Public Class NonMailClass
             End If
             'To
             tadr = tadr.Replace(";", ",")
-            ' Recipients may be separated by commas or semicolons; empty entries get no RCPT TO.
+            ' Recipients may be separated by commas or semicolons; blank entries get no RCPT TO.
             Dim vadr() As String = Split(tadr, ",")
             Dim wsa As Integer
             For wsa = 0 To vadr.Length - 1
                 '宛先
                 Dim vtdr As String
-                If vadr(wsa) <> "" Then
+                If vadr(wsa).Trim <> "" Then
                     vadr(wsa) = vadr(wsa).Trim
                     Dim vtad As New System.Net.Mail.MailAddress(vadr(wsa))
                     vtdr = vtad.Address
@@ -287,7 +287,7 @@ Public Class NonMailClass
                 If wsa = 0 Then
                     vbdy = vbdy & "To: "
                 End If
-                If vadr(wsa) <> "" Then
+                If vadr(wsa).Trim <> "" Then
                     vadr(wsa) = vadr(wsa).Trim
                     Dim vtad As New System.Net.Mail.MailAddress(vadr(wsa))
                     vtdr = vtad.Address
@@ -358,10 +358,10 @@ Public Class NonMailClass
                 Loop
             Else
                 vsdt = vsdt & body
-                ' A line holding only a dot is doubled so the server does not take it as the end
-                ' of data.
+                ' A line starting with a dot gets a second one, which the server takes off again,
+                ' so that a lone dot does not end the data and no leading dot is lost.
                 vsdt = vsdt.Replace( _
-                 vbCrLf & "." & vbCrLf, vbCrLf & ".." & vbCrLf)
+                 vbCrLf & ".", vbCrLf & "..")
             End If
             vrcv = SMTP_WriteAndRead( _
                 vstm, _
@@ -383,6 +383,8 @@ Public Class NonMailClass
                     End If
                 Next
             End If
+            ' With attachments the closing boundary ends the multipart body.
+            If vbdr <> "" Then SMTP_WriteAndRead(vstm, vbCrLf & "--" & vbdr & "--", False)
             '終了コード"\r\n.\r\n"
             vrcv = SMTP_WriteAndRead( _
                 vstm, _
@@ -641,7 +643,7 @@ Public Class NonMailClass
         Try
             'コネクション送信待機
             Dim octk As Long = CONWSEC - (Now.Ticks - LASTTIC) _
-             / 10000 Mod 100000
+             / 10000
             If octk > 0 Then Threading.Thread.Sleep(octk)
 
             'コネクション
@@ -908,8 +910,8 @@ Public Class NonMailClass
                 If vnct.ToLower = "base64" And venc <> "" Then
                     body = POP_Base64(body, venc)
                 Else
-                    ' Undoes dot-stuffing by turning every ".." into ".".
-                    body = body.Replace("..", ".")
+                    ' Undoes dot-stuffing by turning ".." at the start of a line into ".".
+                    body = Regex.Replace(body, "^\.\.", ".", RegexOptions.Multiline)
                 End If
             End If
         Else
@@ -937,7 +939,7 @@ Public Class NonMailClass
                         If vnct.ToLower = "base64" And venc <> "" Then
                             body = body & POP_Base64(vfdt, venc)
                         Else
-                            body = body & vfdt.Replace("..", ".")
+                            body = body & Regex.Replace(vfdt, "^\.\.", ".", RegexOptions.Multiline)
                         End If
                     End If
                 Else
@@ -961,17 +963,23 @@ Public Class NonMailClass
                             vsht = vsht + 4
                             vdat = vbds(wsb).Substring(vsht)
                             ' The base64 data is cut at the first blank line after the part
-                            ' header.
+                            ' header; other data keeps its blank lines.
                             vend = vdat.IndexOf(vbCrLf & vbCrLf)
-                            If vend >= 0 Then
+                            If vend >= 0 And vnct.ToLower = "base64" Then
                                 vdat = vdat.Substring(0, vend)
                             End If
                             If vdat.EndsWith(vbCrLf & "." & vbCrLf) Then
                                 vdat = vdat.Substring(0, vdat.Length - 5)
                             End If
                         End If
-                        ' An empty part gives an empty array and so an empty file.
-                        vtyp = System.Convert.FromBase64String(vdat)
+                        ' An empty part gives an empty array and so an empty file. Data in any
+                        ' other transfer encoding (7bit, 8bit, quoted-printable) is saved as its
+                        ' text in CHARSET.
+                        If vnct.ToLower = "base64" Then
+                            vtyp = System.Convert.FromBase64String(vdat)
+                        Else
+                            vtyp = Encoding.GetEncoding(CHARSET).GetBytes(vdat)
+                        End If
                         pths = pths & POP_WriteFile(vtyp, vext)
                     End If
                 End If
@@ -1004,35 +1012,29 @@ Public Class NonMailClass
         vres = vhed
 
         vhed = vhed.ToLower
+        ' vnxh and vnxr keep the text after the last header name found, so that the search for
+        ' the next header with the same name goes on there once a value has been cut out.
+        Dim vnxh As String = vhed, vnxr As String = vres
         Do
+            vhed = vnxh : vres = vnxr
             vwp1 = vhed.IndexOf(vbLf & key1)
             If vwp1 < 0 Then
                 Return ""
             Else
                 vhed = vhed.Substring(vwp1 + key1.Length + 1)
                 vres = vres.Substring(vwp1 + key1.Length + 1)
+                vnxh = vhed : vnxr = vres
                 vhed.Trim()
                 If vhed.StartsWith(":") Then
                     vhed = vhed.Substring(1)
                     vres = vres.Substring(1)
-                    ' The value runs to the next colon and then back to the line break before it,
-                    ' which drops the next header's name. Without another colon it ends at the
-                    ' first blank line.
-                    vwp1 = vhed.IndexOf(":")
-                    If vwp1 >= 0 Then
-                        vhed = vhed.Substring(0, vwp1)
-                        vres = vres.Substring(0, vwp1)
-                        vwp1 = vhed.LastIndexOf(vbLf)
-                        If vwp1 >= 0 Then
-                            vhed = vhed.Substring(0, vwp1)
-                            vres = vres.Substring(0, vwp1)
-                        End If
-                    Else
-                        vwp1 = vhed.IndexOf(vbLf & vbLf)
-                        If vwp1 >= 0 Then
-                            vhed = vhed.Substring(0, vwp1)
-                            vres = vres.Substring(0, vwp1)
-                        End If
+                    ' The value runs to the first line break that no space follows, so folded
+                    ' lines stay and the next header's name or the blank line ends it. A colon
+                    ' inside the value, as in "Re: ...", is kept.
+                    Dim vnxt As Match = Regex.Match(vhed, "\n[^ ]")
+                    If vnxt.Success Then
+                        vhed = vhed.Substring(0, vnxt.Index)
+                        vres = vres.Substring(0, vnxt.Index)
                     End If
                     vhed = vhed.Replace(vbLf, " ")
                     vres = vres.Replace(vbLf, " ")
