@@ -42,4 +42,8 @@ Public Class ServiceController
         Start()
     End Sub
 
+    ' The stand-in holds no handle to release.
+    Public Sub Close()
+    End Sub
+
 End Class

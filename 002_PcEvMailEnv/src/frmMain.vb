@@ -284,7 +284,7 @@ Public Class frmMain
         Dim vparam As String
         '変数宣言
         Dim vpos As Integer
-        Dim sc As ServiceController
+        Dim sc As ServiceController = Nothing
         Dim outval As String
         Dim cryptval As String
         Try
@@ -524,6 +524,9 @@ Public Class frmMain
         Catch ex As Exception
             '例外発生時
             Call SystemError(FuncName & "." & MethodName, ex)
+        Finally
+            'サービスコントロールオブジェクト解放
+            If sc IsNot Nothing Then sc.Close()
         End Try
     End Sub
 
@@ -816,7 +819,7 @@ Public Class frmMain
         Dim FuncName As String = st.GetFrame(0).GetMethod.ReflectedType.FullName
         Dim MethodName As String = st.GetFrame(0).GetMethod.Name
         '変数宣言
-        Dim sc As ServiceController
+        Dim sc As ServiceController = Nothing
         '定周期処理
         Try
             'サービスコントロールオブジェクト生成
@@ -833,6 +836,9 @@ Public Class frmMain
             Call SystemError(FuncName & "." & MethodName, ex, False)
             btnStart.Enabled = False
             btnStop.Enabled = False
+        Finally
+            'サービスコントロールオブジェクト解放
+            If sc IsNot Nothing Then sc.Close()
         End Try
     End Sub
 
