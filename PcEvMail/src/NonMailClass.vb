@@ -414,7 +414,7 @@ Public Class NonMailClass
 
     Private Function SMTP_EHLO_Check( _
         ByVal rst As String, _
-        ByVal key As String) As String
+        ByVal key As String) As Boolean
 
         ' Splits the EHLO reply at CR. Returns True when some line holds key at a later position
         ' than "AUTH", or anywhere on a line without "AUTH".
@@ -684,7 +684,7 @@ Public Class NonMailClass
                 End If
             End If
             If apop Then
-                Dim vcmd As String = POP_CreateCRAM_MD5(vapk, pass)
+                Dim vcmd As String = POP_CreateAPOP_MD5(vapk, pass)
                 vrcv = POP_WriteAndRead( _
                     vstm, _
                     "APOP " & user & " " & vcmd & vbCrLf)
@@ -732,7 +732,7 @@ Public Class NonMailClass
 
     End Function
 
-    Private Function POP_CreateCRAM_MD5( _
+    Private Function POP_CreateAPOP_MD5( _
         ByVal dat As String, _
         ByVal pas As String) As String
 
@@ -1179,8 +1179,8 @@ Public Class NonMailClass
         ByVal fdt() As Byte, _
         ByVal ext As String) As String
 
-        Dim vwrt As Stream = Nothing
-        Dim vrdr As BinaryWriter = Nothing
+        Dim vstm As Stream = Nothing
+        Dim vwrt As BinaryWriter = Nothing
         Dim vpth As String = ""
 
         Try
@@ -1189,17 +1189,17 @@ Public Class NonMailClass
             ' Files are named by an eight-digit counter, e.g. 00000001.pdf, wrapping to 1 after
             ' 99999999. FileMode.Create overwrites a file with the same name.
             vpth = TEMPFLD & "\" & PTHSSEC.ToString("00000000") & ext
-            vwrt = System.IO.File.Open( _
+            vstm = System.IO.File.Open( _
              vpth, _
              FileMode.Create, _
              FileAccess.Write)
-            vrdr = New BinaryWriter(vwrt)
-            vrdr.Write(fdt)
+            vwrt = New BinaryWriter(vstm)
+            vwrt.Write(fdt)
         Catch ex As Exception
             Throw ex
         Finally
-            If vrdr IsNot Nothing Then vrdr.Close()
             If vwrt IsNot Nothing Then vwrt.Close()
+            If vstm IsNot Nothing Then vstm.Close()
         End Try
 
         Return vpth
