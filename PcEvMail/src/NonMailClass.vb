@@ -275,10 +275,9 @@ Public Class NonMailClass
             End If
             Dim vbdy As String = ""
             vbdy = vbdy & "X-Mail-Agent: NonMailNet by RalroLin" & vbCrLf
-            Dim vfnm As New System.Net.Mail.MailAddress(fadr)
             ' A display name stays plain when every character is one byte in Shift_JIS, and
             ' becomes an encoded word otherwise.
-            Dim vfnam As String = vfnm.DisplayName
+            Dim vfnam As String = vfad.DisplayName
             vbdy = vbdy & _
              "From: " & SMTP_Base64(vfnam, 1, False) & _
              "<" & vfdr & ">" & vbCrLf
@@ -291,8 +290,7 @@ Public Class NonMailClass
                     vadr(wsa) = vadr(wsa).Trim
                     Dim vtad As New System.Net.Mail.MailAddress(vadr(wsa))
                     vtdr = vtad.Address
-                    Dim vtn As New System.Net.Mail.MailAddress(vadr(wsa))
-                    vtnm = vtn.DisplayName
+                    vtnm = vtad.DisplayName
                     vbdy = vbdy & _
                      SMTP_Base64(vtnm, 1, False) & _
                      "<" & vtdr & ">"
@@ -622,7 +620,7 @@ Public Class NonMailClass
     End Function
 
     '**********************************************************************
-    'Mail Receve
+    'Mail Receive
     '**********************************************************************
 
     Public Function PopRecv( _
@@ -1024,7 +1022,6 @@ Public Class NonMailClass
                 vhed = vhed.Substring(vwp1 + key1.Length + 1)
                 vres = vres.Substring(vwp1 + key1.Length + 1)
                 vnxh = vhed : vnxr = vres
-                vhed.Trim()
                 If vhed.StartsWith(":") Then
                     vhed = vhed.Substring(1)
                     vres = vres.Substring(1)
