@@ -57,7 +57,7 @@ Public Class NonMailClass
         Try
             'コネクション送信待機
             Dim octk As Long = CONWSEC - (Now.Ticks - LASTTIC) _
-             / 10000
+             / TimeSpan.TicksPerMillisecond
             ' Keeps at least CONWSEC ms between connections of this instance, SMTP or POP.
             ' Example: if the last one closed 2000 ms ago, this sleeps 3000 ms.
             If octk > 0 Then Threading.Thread.Sleep(octk)
@@ -192,7 +192,7 @@ Public Class NonMailClass
                 ElseIf vrcv.IndexOf("2") = 0 Or vrcv.IndexOf("3") = 0 Then
                     ' PLAIN sends user as both the authorization and the login name, separated by
                     ' NUL characters.
-                    vsnd = user & Chr(0) & user & Chr(0) & pass
+                    vsnd = user & ControlChars.NullChar & user & ControlChars.NullChar & pass
                     vrcv = SMTP_WriteAndRead( _
                         vstm, _
                         SMTP_Base64(vsnd, 0, True) & vbCrLf, True)
@@ -315,7 +315,7 @@ Public Class NonMailClass
                  "_" & Now.Ticks.ToString("00000000000000000000")
                 vbdy = vbdy & _
                  "Content-Type: multipart/mixed; boundary=" & _
-                 Chr(34) & vbdr & Chr(34) & vbCrLf
+                 ControlChars.Quote & vbdr & ControlChars.Quote & vbCrLf
                 ' The blank line ends the top-level header, and the first boundary follows with no
                 ' preamble.
                 vbdy = vbdy & _
@@ -329,8 +329,8 @@ Public Class NonMailClass
             ' these lines continue the message header, and their blank line ends it.
             Dim vsdt As String = ""
             vsdt = vsdt & _
-             "Content-Type: text/plain; charset=" & Chr(34) & CHARSET & _
-             Chr(34) & vbCrLf
+             "Content-Type: text/plain; charset=" & ControlChars.Quote & CHARSET & _
+             ControlChars.Quote & vbCrLf
             vsdt = vsdt & _
              "Content-Transfer-Encoding: " & CHARBIT & vbCrLf
             vsdt = vsdt & vbCrLf
@@ -416,7 +416,7 @@ Public Class NonMailClass
 
         ' Splits the EHLO reply at CR. Returns True when some line holds key at a later position
         ' than "AUTH", or anywhere on a line without "AUTH".
-        Dim vtmp() As String = rst.Split(Chr(13))
+        Dim vtmp() As String = rst.Split(ControlChars.Cr)
         Dim wsa As Integer
         For wsa = 0 To vtmp.Length - 1
             Dim vau = vtmp(wsa).ToUpper.IndexOf("AUTH")
@@ -472,12 +472,12 @@ Public Class NonMailClass
             ' The file name is written both as the Content-Type name and as the
             ' Content-Disposition filename, as an encoded word when it is not plain single-byte
             ' text.
-            vban = vban & vbTab & "name=" & Chr(34) & _
-             SMTP_Base64(vfnm, 1, False) & Chr(34) & vbCrLf
+            vban = vban & vbTab & "name=" & ControlChars.Quote & _
+             SMTP_Base64(vfnm, 1, False) & ControlChars.Quote & vbCrLf
             vban = vban & "Content-Transfer-Encoding: base64" & vbCrLf
             vban = vban & "Content-Disposition: attachment;" & vbCrLf
-            vban = vban & vbTab & "filename=" & Chr(34) & _
-             SMTP_Base64(vfnm, 1, False) & Chr(34) & vbCrLf
+            vban = vban & vbTab & "filename=" & ControlChars.Quote & _
+             SMTP_Base64(vfnm, 1, False) & ControlChars.Quote & vbCrLf
             vban = vban & vbCrLf
             SMTP_WriteAndRead( _
                 stm, _
@@ -641,7 +641,7 @@ Public Class NonMailClass
         Try
             'コネクション送信待機
             Dim octk As Long = CONWSEC - (Now.Ticks - LASTTIC) _
-             / 10000
+             / TimeSpan.TicksPerMillisecond
             If octk > 0 Then Threading.Thread.Sleep(octk)
 
             'コネクション
